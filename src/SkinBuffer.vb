@@ -9,6 +9,18 @@ Public Class SkinBuffer
     Public HBuffer As BlurBuffer
     Public pBlend As WinAPI.BlendFunction
     ''' <summary>
+    ''' A memory DC with a 32-bit ARGB bitmap of the given size selected. Both blur buffers are as
+    ''' large, so any part of the frame can be blurred.
+    ''' </summary>
+    Public Sub New(ByVal Width As Int32, ByVal Height As Int32)
+        Me.HBitmap = New Bitmap(Width, Height, Imaging.PixelFormat.Format32bppArgb).GetHbitmap(Color.FromArgb(0))
+        Me.DC = CreateCompatibleDC(IntPtr.Zero)
+        SelectObject(Me.DC, Me.HBitmap)
+        Me.HBuffer = New BlurBuffer(Me.DC, Width, Height)
+        Me.VBuffer = New BlurBuffer(Me.DC, Width, Height)
+        Me.pBlend = New WinAPI.BlendFunction(0, 0, 255, AlphaFormatFlags.Alpha)
+    End Sub
+    ''' <summary>
     ''' Turns an image state into a source row and draws at the origin, sized to the block.
     ''' </summary>
     Public Sub DrawPart(ByRef Img As SkinImg, ByVal State As ImgState, ByRef Block As Size)

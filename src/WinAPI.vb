@@ -326,6 +326,20 @@ Public Module WinAPI
         AbortIfHang = &H2
         NoTimeOutIfNotHung = &H8
     End Enum
+    Public Const GWL_STYLE As Integer = -16
+    Public Const GWL_EXSTYLE As Integer = -20
+    Public Const GWLP_HWNDPARENT As Integer = -8
+    Public Const WS_MAXIMIZE As Integer = &H1000000
+    Public Const WS_EX_TOPMOST As Integer = &H8
+    Public Const WM_GETICON As Integer = &H7F
+    Public Const WM_QUERYDRAGICON As Integer = &H37
+    Public Const SWP_NOSIZE As Integer = &H1
+    Public Const SWP_NOMOVE As Integer = &H2
+    Public Const SWP_NOZORDER As Integer = &H4
+    Public Const SWP_FRAMECHANGED As Integer = &H20
+    Public Const ULW_ALPHA As Integer = &H2
+    Public Const AW_HIDE As Integer = &H10000
+    Public Const AW_BLEND As Integer = &H80000
 #End Region
 
 #Region "API Functions"
