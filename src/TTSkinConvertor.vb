@@ -17,9 +17,9 @@ Public Class TTSkinConvertor
             IO.File.SetAttributes(Filename, IO.FileAttributes.Normal)
         Next
 
-        Dim MaximizedIniFile As New IniFile(SrcPath & "\Maximized\Skin.ini")
-        Dim NormalIniFile As New IniFile(SrcPath & "\Normal\Skin.ini")
-        Dim IniFile As New IniFile(DistPath & "\Skin.ini")
+        Dim MaximizedIniFile As New IniFile(SrcPath & "/Maximized/Skin.ini")
+        Dim NormalIniFile As New IniFile(SrcPath & "/Normal/Skin.ini")
+        Dim IniFile As New IniFile(DistPath & "/Skin.ini")
 
         Dim MaxPos As Point = Globals.GetPoint(MaximizedIniFile, "MAX-BUTTON")
         Dim MinPos As Point = Globals.GetPoint(MaximizedIniFile, "MIN-BUTTON")
@@ -38,14 +38,14 @@ Public Class TTSkinConvertor
         ' Height/6 is taken as one button frame. Example: a maximized image 120 high and a normal
         ' one 108 high shift the button down by 20 - 18 = 2. Widths of 30 and 26 shift it right by
         ' 4.
-        MinPos.Y = Globals.GetPoint(MaximizedIniFile, "MIN-BUTTON").Y + ((Bitmap.FromFile(IO.Path.Combine(SrcPath, "Maximized\Min-Button.png")).Height / 6) - (Bitmap.FromFile(IO.Path.Combine(SrcPath, "Normal\Min-Button.png")).Height / 6))
-        ClosePos.Y = Globals.GetPoint(MaximizedIniFile, "CLOSE-BUTTON").Y + ((Bitmap.FromFile(IO.Path.Combine(SrcPath, "Maximized\Close-Button.png")).Height / 6) - (Bitmap.FromFile(IO.Path.Combine(SrcPath, "Normal\Close-Button.png")).Height / 6))
-        MinPos.X = Globals.GetPoint(MaximizedIniFile, "MIN-BUTTON").X + (Bitmap.FromFile(IO.Path.Combine(SrcPath, "Maximized\Min-Button.png")).Width - Bitmap.FromFile(IO.Path.Combine(SrcPath, "Normal\Min-Button.png")).Width)
-        ClosePos.X = Globals.GetPoint(MaximizedIniFile, "CLOSE-BUTTON").X + (Bitmap.FromFile(IO.Path.Combine(SrcPath, "Maximized\Close-Button.png")).Width - Bitmap.FromFile(IO.Path.Combine(SrcPath, "Normal\Close-Button.png")).Width)
+        MinPos.Y = Globals.GetPoint(MaximizedIniFile, "MIN-BUTTON").Y + ((Bitmap.FromFile(IO.Path.Combine(SrcPath, "Maximized/Min-Button.png")).Height / 6) - (Bitmap.FromFile(IO.Path.Combine(SrcPath, "Normal/Min-Button.png")).Height / 6))
+        ClosePos.Y = Globals.GetPoint(MaximizedIniFile, "CLOSE-BUTTON").Y + ((Bitmap.FromFile(IO.Path.Combine(SrcPath, "Maximized/Close-Button.png")).Height / 6) - (Bitmap.FromFile(IO.Path.Combine(SrcPath, "Normal/Close-Button.png")).Height / 6))
+        MinPos.X = Globals.GetPoint(MaximizedIniFile, "MIN-BUTTON").X + (Bitmap.FromFile(IO.Path.Combine(SrcPath, "Maximized/Min-Button.png")).Width - Bitmap.FromFile(IO.Path.Combine(SrcPath, "Normal/Min-Button.png")).Width)
+        ClosePos.X = Globals.GetPoint(MaximizedIniFile, "CLOSE-BUTTON").X + (Bitmap.FromFile(IO.Path.Combine(SrcPath, "Maximized/Close-Button.png")).Width - Bitmap.FromFile(IO.Path.Combine(SrcPath, "Normal/Close-Button.png")).Width)
 
         IniFile.WriteValue("CAPTION", "PosY", NormalIniFile.GetInteger("CAPTION", "PosY", 0) + 5)
 
-        IniFile.WriteValue("CAPTION", "MaximizedBrush", MaximizedIniFile.GetString("CAPTION", "Brush", "0,0,0,0"))
+        IniFile.WriteValue("CAPTION", "MaximizedColor", MaximizedIniFile.GetString("CAPTION", "Brush", "0,0,0,0"))
 
         Globals.SetMargins(IniFile, "WindowRect", WindowRect)
         Globals.SetMargins(IniFile, "MaxWindowRect", MaxWindowRect)
@@ -80,7 +80,12 @@ Public Class TTSkinConvertor
         MessageBox.Show("Skin Converted Successfully , It is found in the skin menu")
     End Sub
 
+    ''' <summary>
+    ''' Converts each skin folder into Themes, under the folder's own name.
+    ''' </summary>
     Sub BatchConvert(ByVal Paths() As String)
-
+        For Each SrcPath As String In Paths
+            Convert(SrcPath, IO.Path.Combine("Themes", IO.Path.GetFileName(SrcPath)))
+        Next
     End Sub
 End Class

@@ -146,6 +146,8 @@ Public Class WindowsManager
     End Sub
     Private Sub On_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Settings.Save()
+        ' The tray icon leaves the tray now; left to its finalizer, it outlives the display.
+        TrayIcon.Dispose()
     End Sub
     Private Sub ExitItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitItem.Click
         Me.Close()
@@ -175,7 +177,7 @@ Public Class WindowsManager
         If OBrowse.ShowDialog = Windows.Forms.DialogResult.Cancel Then Exit Sub
         ' A source folder without a Normal subfolder is rejected before anything is converted.
         If Not IO.Directory.Exists(IO.Path.Combine(OBrowse.SelectedPath, "Normal")) Then MessageBox.Show("This not a valid TrueTransparncey Skin") : Exit Sub
-        TTSkinConvertor.Convert(OBrowse.SelectedPath, IO.Path.Combine("themes\", IO.Path.GetFileName(OBrowse.SelectedPath)))
+        TTSkinConvertor.Convert(OBrowse.SelectedPath, IO.Path.Combine("Themes", IO.Path.GetFileName(OBrowse.SelectedPath)))
         RefreshSkinItems()
     End Sub
     Private Sub BlurValueItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BlurValueItem.Click
