@@ -178,6 +178,7 @@ Public Class JobTests
     ''' </summary>
     Shared Function TTSkin(ByVal Name As String) As String
         Dim Folder As String = Path.Combine(Path.GetTempPath, Name)
+        If Directory.Exists(Path.Combine("Themes", Name)) Then Directory.Delete(Path.Combine("Themes", Name), True)
         For Each Kind As String In {"Normal", "Maximized"}
             Directory.CreateDirectory(Path.Combine(Folder, Kind))
             File.WriteAllText(Path.Combine(Folder, Kind, "Skin.ini"), "[TOP]" & vbLf & "BorderSize=7" & vbLf & "[MIN-BUTTON]" & vbLf & "PosX=40" & vbLf & "PosY=2" & vbLf & "[CAPTION]" & vbLf & "PosY=3" & vbLf & "Brush=1,2,3,255" & vbLf)
