@@ -63,21 +63,18 @@ void *SelectObject(void *dc, void *bitmap)
     return old;
 }
 
+/* Only BLACKNESS, which clears to transparent black, is asked for. */
 int BitBlt(void *dc, int x, int y, int width, int height, void *src, int sx, int sy, unsigned rop)
 {
     stub_lock();
-    Dc *d = find_dc(dc), *s = find_dc(src);
-    int ok = d != NULL;
+    Dc *d = find_dc(dc);
+    int ok = d && rop == 0x42;
     if (ok) {
+        void *brush;
         GdipSetCompositingMode(d->graphics, 1 /* source copy */);
-        if (rop == 0x42 /* BLACKNESS, cleared to transparent black */ || !s) {
-            void *brush;
-            GdipCreateSolidFill(0, &brush);
-            GdipFillRectangleI(d->graphics, brush, x, y, width, height);
-            GdipDeleteBrush(brush);
-        } else {
-            draw(d->graphics, s->bitmap, x, y, width, height, sx, sy, width, height);
-        }
+        GdipCreateSolidFill(0, &brush);
+        GdipFillRectangleI(d->graphics, brush, x, y, width, height);
+        GdipDeleteBrush(brush);
         GdipSetCompositingMode(d->graphics, 0);
     }
     stub_unlock();

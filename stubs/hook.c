@@ -19,8 +19,6 @@ enum { Activated = 0x401, TitledChanged, IconChanged, Closed, MinMax, Sized, Mov
 static pthread_t reader;
 static volatile int running;
 static Window program;
-void set_foreground(intptr_t hwnd);
-intptr_t GetForegroundWindow(void);
 
 static Window find_program(Display *d, Window parent)
 {
@@ -77,7 +75,7 @@ static void *load_icon(const char *file)
 }
 
 /* Runs one line of the pipe; a line it does not know is shown on standard error. */
-void DesktopCommand(const char *line)
+static void desktop_command(const char *line)
 {
     char command[32] = "", rest[1024] = "";
     long hwnd = 0;
@@ -151,7 +149,7 @@ static void *read_pipe(void *unused)
         char *end;
         while ((end = strchr(buffer, '\n'))) {
             *end = 0;
-            DesktopCommand(buffer);
+            desktop_command(buffer);
             length -= end + 1 - buffer;
             memmove(buffer, end + 1, length + 1);
         }

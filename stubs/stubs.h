@@ -18,15 +18,12 @@ int GdipGetImageGraphicsContext(void *image, void **graphics);
 int GdipDeleteGraphics(void *graphics);
 int GdipDrawImageRectRect(void *graphics, void *image, float dx, float dy, float dw, float dh, float sx, float sy, float sw, float sh, int unit, void *attributes, void *callback, void *data);
 int GdipSetCompositingMode(void *graphics, int mode);
-int GdipSetInterpolationMode(void *graphics, int mode);
 int GdipCreateSolidFill(uint32_t argb, void **brush);
 int GdipDeleteBrush(void *brush);
 int GdipFillRectangleI(void *graphics, void *brush, int x, int y, int width, int height);
 int GdipBitmapLockBits(void *bitmap, const GpRect *rect, unsigned flags, int format, BitmapData *data);
 int GdipBitmapUnlockBits(void *bitmap, BitmapData *data);
 int GdipCreateBitmapFromFile(const uint16_t *file, void **bitmap);
-int GdipGetImageWidth(void *image, unsigned *width);
-int GdipGetImageHeight(void *image, unsigned *height);
 #define PixelFormat32bppARGB 0x26200A
 
 typedef struct Win {
@@ -50,3 +47,5 @@ void post_to_program(int msg, intptr_t wparam, intptr_t lparam);
 void desktop_close(Win *w);
 void desktop_show(Win *w, int visible);
 void desktop_maximize(Win *w, int maximized);
+intptr_t GetForegroundWindow(void);
+void set_foreground(intptr_t hwnd);
