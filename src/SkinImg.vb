@@ -14,7 +14,7 @@ Public Class SkinImg
         If IO.File.Exists(ImageFile) = False Then
             ' A missing file still gets a 1x1 bitmap, so the handle and DC below are always
             ' created.
-            Me.Bitmap = New Bitmap(1, 1, Imaging.PixelFormat.Format48bppRgb)
+            Me.Bitmap = New Bitmap(1, 1, Imaging.PixelFormat.Format24bppRgb)
         End If
         If IO.File.Exists(ImageFile) Then
             Me.Bitmap = New Bitmap(ImageFile, True)

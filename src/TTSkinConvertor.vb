@@ -45,7 +45,7 @@ Public Class TTSkinConvertor
 
         IniFile.WriteValue("CAPTION", "PosY", NormalIniFile.GetInteger("CAPTION", "PosY", 0) + 5)
 
-        IniFile.WriteValue("CAPTION", "MaximizedColor", MaximizedIniFile.GetString("CAPTION", "Brush", "0,0,0,0"))
+        IniFile.WriteValue("CAPTION", "MaximizedBrush", MaximizedIniFile.GetString("CAPTION", "Brush", "0,0,0,0"))
 
         Globals.SetMargins(IniFile, "WindowRect", WindowRect)
         Globals.SetMargins(IniFile, "MaxWindowRect", MaxWindowRect)

@@ -174,14 +174,15 @@ Public Class JobTests
 
     ''' <summary>
     ''' A small TTSkin folder: Normal and Maximized, each with Skin.ini, a top and buttons whose
-    ''' frames are 18 high in Normal and 20 in Maximized.
+    ''' frames are 18 high in Normal and 20 in Maximized, and a red caption in Normal and a blue one in
+    ''' Maximized.
     ''' </summary>
     Shared Function TTSkin(ByVal Name As String) As String
         Dim Folder As String = Path.Combine(Path.GetTempPath, Name)
         If Directory.Exists(Path.Combine("Themes", Name)) Then Directory.Delete(Path.Combine("Themes", Name), True)
         For Each Kind As String In {"Normal", "Maximized"}
             Directory.CreateDirectory(Path.Combine(Folder, Kind))
-            File.WriteAllText(Path.Combine(Folder, Kind, "Skin.ini"), "[TOP]" & vbLf & "BorderSize=7" & vbLf & "[MIN-BUTTON]" & vbLf & "PosX=40" & vbLf & "PosY=2" & vbLf & "[CAPTION]" & vbLf & "PosY=3" & vbLf & "Brush=1,2,3,255" & vbLf)
+            File.WriteAllText(Path.Combine(Folder, Kind, "Skin.ini"), "[TOP]" & vbLf & "BorderSize=7" & vbLf & "[MIN-BUTTON]" & vbLf & "PosX=40" & vbLf & "PosY=2" & vbLf & "[CAPTION]" & vbLf & "PosY=3" & vbLf & "FontName=Sans" & vbLf & "FontSize=9" & vbLf & "Brush=" & If(Kind = "Normal", "255,0,0,255", "0,0,255,255") & vbLf)
             For Each Image As String In {"Top", "Min-Button", "Max-Button", "Close-Button"}
                 Using Bmp As New Bitmap(20, If(Kind = "Normal", 108, 120))
                     Bmp.Save(Path.Combine(Folder, Kind, Image & ".png"))
@@ -195,20 +196,29 @@ Public Class JobTests
         RunAndAnswer(Sub() TTSkinConvertor.Convert(TTSkin("Glass"), Path.Combine("Themes", "Glass")), New String() {Nothing})
         Dim Theme As New IniFile(Path.Combine("Themes", "Glass", "Skin.ini"))
         Assert.True(File.Exists(Path.Combine("Themes", "Glass", "Res-Button.png")) And File.Exists(Path.Combine("Themes", "Glass", "MaximizedTop.png")))
-        Assert.Equal("1,2,3,255", Theme.GetString("CAPTION", "MaximizedColor", ""))
+        Assert.Equal("0,0,255,255", Theme.GetString("CAPTION", "MaximizedBrush", ""))
         Assert.Equal(8, Theme.GetInteger("CAPTION", "PosY", 0))
         Assert.Equal(4, Theme.GetInteger("MIN-BUTTON", "MaximizedPosY", 0))
         Assert.Equal(7, Theme.GetInteger("MaxWindowRect", "Top", 0))
         Assert.Equal("", Theme.GetString("TOP", "BorderSize", "") & Theme.GetString("MaxWindowRect", "Bottom", ""))
         Run(Sub() Manager.RefreshSkinItems())
-        Assert.True(Run(Function() Manager.SkinItem.DropDownItems.Cast(Of ToolStripItem).Any(Function(i) i.Text = "Glass")))
+        ' Picked from Tray > Skin, as a user does; a converted theme has no Reflection.png.
+        Try
+            Run(Sub() Manager.SkinItem.DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text = "Glass").PerformClick())
+            Assert.Equal("Glass", Settings.ThemeName)
+            Dim Caption As SkinFont = GetType(BSSkin).GetField("Caption", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(Settings.GSkin)
+            Assert.Equal(Color.Red.ToArgb, Caption(False).Color.ToArgb)
+            Assert.Equal(Color.Blue.ToArgb, Caption(True).Color.ToArgb)
+        Finally
+            Run(Sub() Manager.SkinItem.DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text = "Vista Aero Standard").PerformClick())
+        End Try
     End Sub
 
     <Fact> Public Sub BatchConvertConvertsEachFolder()
         Dim Folders() As String = {TTSkin("First"), TTSkin("Second")}
         RunAndAnswer(Sub() Call New TTSkinConvertor().BatchConvert(Folders), Nothing, Nothing)
         For Each Name As String In {"First", "Second"}
-            Assert.Equal("1,2,3,255", New IniFile(Path.Combine("Themes", Name, "Skin.ini")).GetString("CAPTION", "MaximizedColor", ""))
+            Assert.Equal("0,0,255,255", New IniFile(Path.Combine("Themes", Name, "Skin.ini")).GetString("CAPTION", "MaximizedBrush", ""))
         Next
     End Sub
 

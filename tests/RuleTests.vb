@@ -47,7 +47,7 @@ Public Class RuleTests
     End Sub
 
     <Fact> Public Sub CaptionColoursAreRedGreenBlueAlpha()
-        Dim Caption As New SkinFont(Ini("[CAPTION]", "FontName=Sans", "FontSize=9", "Color=10,20,30,40", "MaximizedColor=1,2,3,4"))
+        Dim Caption As New SkinFont(Ini("[CAPTION]", "FontName=Sans", "FontSize=9", "Brush=10,20,30,40", "MaximizedBrush=1,2,3,4"))
         Assert.Equal(Color.FromArgb(40, 10, 20, 30).ToArgb, Caption(False).Color.ToArgb)
         Assert.Equal(Color.FromArgb(4, 1, 2, 3).ToArgb, Caption(True).Color.ToArgb)
     End Sub
