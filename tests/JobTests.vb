@@ -103,6 +103,13 @@ Public Class JobTests
         Expect(Function() Manager.GetSkinWindow(400) Is Nothing)
     End Sub
 
+    ''' <summary>
+    ''' Picks a theme from Tray > Skin, as a user does.
+    ''' </summary>
+    Shared Sub PickTheme(ByVal Name As String)
+        Run(Sub() Manager.SkinItem.DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text = Name).PerformClick())
+    End Sub
+
     <Fact> Public Sub PickedThemeRedrawsEveryWindow()
         Dim Skin As SkinWindow = Open(500, "nx")
         Dim Tall As String = Path.Combine("Themes", "Tall")
@@ -111,11 +118,10 @@ Public Class JobTests
             Top.Save(Path.Combine(Tall, "Top.png"))
         End Using
         Run(Sub() Manager.RefreshSkinItems())
-        Dim Click = Sub(Name As String) Run(Sub() Manager.SkinItem.DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text = Name).PerformClick())
-        Click("Tall")
+        PickTheme("Tall")
         Assert.Equal("Tall", Settings.ThemeName)
         Assert.Equal(40, Frame(Skin.Top).Height)
-        Click("Vista Aero Standard")
+        PickTheme("Vista Aero Standard")
         Assert.Equal(30, Frame(Skin.Top).Height)
         Send("close 500")
     End Sub
@@ -202,16 +208,13 @@ Public Class JobTests
         Assert.Equal(7, Theme.GetInteger("MaxWindowRect", "Top", 0))
         Assert.Equal("", Theme.GetString("TOP", "BorderSize", "") & Theme.GetString("MaxWindowRect", "Bottom", ""))
         Run(Sub() Manager.RefreshSkinItems())
-        ' Picked from Tray > Skin, as a user does; a converted theme has no Reflection.png.
-        Try
-            Run(Sub() Manager.SkinItem.DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text = "Glass").PerformClick())
-            Assert.Equal("Glass", Settings.ThemeName)
-            Dim Caption As SkinFont = GetType(BSSkin).GetField("Caption", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(Settings.GSkin)
-            Assert.Equal(Color.Red.ToArgb, Caption(False).Color.ToArgb)
-            Assert.Equal(Color.Blue.ToArgb, Caption(True).Color.ToArgb)
-        Finally
-            Run(Sub() Manager.SkinItem.DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text = "Vista Aero Standard").PerformClick())
-        End Try
+        ' A converted theme has no Reflection.png.
+        PickTheme("Glass")
+        Assert.Equal("Glass", Settings.ThemeName)
+        Dim Caption As SkinFont = GetType(BSSkin).GetField("Caption", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(Settings.GSkin)
+        Assert.Equal(Color.Red.ToArgb, Caption(False).Color.ToArgb)
+        Assert.Equal(Color.Blue.ToArgb, Caption(True).Color.ToArgb)
+        PickTheme("Vista Aero Standard")
     End Sub
 
     <Fact> Public Sub BatchConvertConvertsEachFolder()
