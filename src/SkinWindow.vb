@@ -222,7 +222,7 @@ Public Class SkinWindow
         If Not Maximized Then
             If Settings.BlurEnabled And Not Maximized Then Skin.DrawBlur(Globals.BorderID.Top, New Rectangle(TopPos.X, TopPos.Y, TopSrcRect.Width, TopSrcRect.Height), New Point(TopSrcRect.X, TopSrcRect.Y))
             Skin.DrawBorder(Globals.BorderID.Top, State, TopSrcRect)
-            If Settings.Reflection And State = Globals.ImgState.Activate Then Skin.DrawReflection(X, Y, Width, Top.Height, Maximized)
+            If Settings.Reflection And State = Globals.ImgState.Activate Then Skin.DrawReflection(X, Y, Width, Skin.TopImg.Height, Maximized)
             Skin.DrawTitle(ParentTitle, TopSrcRect, ParentIcon, Top.ParentBtns, State, Maximized)
         End If
 
@@ -235,7 +235,7 @@ Public Class SkinWindow
 
         ' All drawing into the shared buffer must finish before these calls, since every window
         ' copies from it.
-        LayeredUpdate(Top.Handle, TopPos, TopSrcRect)
+        LayeredUpdate(Top.Handle, TopPos, If(Maximized, MaximizedTopSrcRect, TopSrcRect))
         LayeredUpdate(Left.Handle, LeftPos, LeftSrcRect)
         LayeredUpdate(Right.Handle, RightPos, RightSrcRect)
         LayeredUpdate(Bottom.Handle, BottomPos, BottomSrcRect)

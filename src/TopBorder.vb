@@ -13,6 +13,7 @@ Imports System.Runtime.InteropServices
     Public ParentTitle As String
     Public Event BtnStateChanged()
     Public Skin As BSSkin
+    Dim PressedBtn As Globals.BtnTest
 
     Public Sub New(ByVal hWndParent As IntPtr, ByVal Theme As BSSkin)
         MyBase.New(Globals.BorderID.Top, Cursors.Arrow, hWndParent)
@@ -27,17 +28,18 @@ Imports System.Runtime.InteropServices
     End Sub
     Public Sub TopMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            ' A double click is forwarded as a caption double-click, so the parent decides on its
-            ' own whether to maximize or restore.
-            If e.Clicks = 2 Then
+            Dim r As Globals.BtnTest = Skin.HitTest(e.Location, Me.Pos.Size, ParentBtns, (GetWindowLong(hWndParent, GetWindowLongFlags.Style) And WindowStyles.Maximize) <> 0)
+            ' A double click off the buttons is forwarded as a caption double-click, so the parent
+            ' decides on its own whether to maximize or restore.
+            If e.Clicks = 2 And r = Globals.BtnTest.TopBorder Then
                 ReleaseCapture()
                 MouseDblClick()
             ElseIf ParentBtns.MouseOver = Globals.BtnTest.TopBorder Then
                 EnterState(HitTestValues.Caption)
             Else
                 ' A press on a button only marks it pressed; the action waits for the mouse-up.
-                Dim r As Globals.BtnTest = Skin.HitTest(e.Location, Me.Pos.Size, ParentBtns, (GetWindowLong(hWndParent, GetWindowLongFlags.Style) And WindowStyles.Maximize) <> 0)
                 ParentBtns.MouseOver = r
+                PressedBtn = r
                 ParentBtns.OverState = Globals.BtnState.Pressed
                 RaiseEvent BtnStateChanged()
             End If
@@ -59,9 +61,11 @@ Imports System.Runtime.InteropServices
         Dim ResBox As Boolean = (GetWindowLong(hWndParent, GetWindowLongFlags.Style) And WindowStyles.Maximize) <> 0
         If e.Button = MouseButtons.Left Then
             ReleaseCapture()
-            ' The action depends on the button under the release point, not on the one that was
-            ' pressed.
-            Select Case Skin.HitTest(e.Location, Me.Pos.Size, ParentBtns, (GetWindowLong(hWndParent, GetWindowLongFlags.Style) And WindowStyles.Maximize) <> 0)
+            ' The pressed button acts only when the release point is over that same button.
+            Dim Released As Globals.BtnTest = Skin.HitTest(e.Location, Me.Pos.Size, ParentBtns, (GetWindowLong(hWndParent, GetWindowLongFlags.Style) And WindowStyles.Maximize) <> 0)
+            If Released <> PressedBtn Then Released = Globals.BtnTest.TopBorder
+            PressedBtn = Globals.BtnTest.TopBorder
+            Select Case Released
                 Case Globals.BtnTest.Min
                     SendMessageTimeout(hWndParent, WindowMessages.SysCommand, New IntPtr(SystemCommands.Minimize), IntPtr.Zero, SendMessageTimeOutFlags.AbortIfHang, 0, Nothing)
                 ' Maximize and restore both go through the caption double-click, so the parent

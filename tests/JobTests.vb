@@ -62,6 +62,7 @@ Public Class JobTests
         Expect(Function() Skin.Maximized And Not Skin.Left.Visible)
         Assert.True(Skin.Top.ParentBtns.ResBox And Not Skin.Top.ParentBtns.MaxBox)
         Assert.Equal(Screen.PrimaryScreen.Bounds.Width, Frame(Skin.Top).Width)
+        Assert.Equal(22, Frame(Skin.Top).Height)  ' the maximized top's, not the normal one's 30
         Send("restore 300")
         Expect(Function() Not Skin.Maximized And Skin.Left.Visible And Frame(Skin.Top).Width = 410)
 
@@ -90,15 +91,19 @@ Public Class JobTests
         Dim Skin As SkinWindow = Open(400, "nx")
         ' Right-aligned from the theme: Close 44 wide at 6, Max at 50 and Min at 76, each 26 wide.
         Dim Width As Integer = Frame(Skin.Top).Width
-        Mouse(Skin, True, Width - 30)
-        Assert.Equal(BtnTest.Close, Skin.Top.ParentBtns.MouseOver)
+        Mouse(Skin, True, Width - 60)
+        Assert.Equal(BtnTest.Max, Skin.Top.ParentBtns.MouseOver)
         Assert.Equal(BtnState.Pressed, Skin.Top.ParentBtns.OverState)
         Mouse(Skin, False, Width - 60)
         Expect(Function() Skin.Maximized)
         Mouse(Skin, True, 200, 2)
         Expect(Function() Not Skin.Maximized)
+        Mouse(Skin, True, Width - 90)
         Mouse(Skin, False, Width - 90)
         Expect(Function() Not Skin.Top.Visible)
+        Send("show 400")
+        Expect(Function() Skin.Top.Visible)
+        Mouse(Skin, True, Width - 30)
         Mouse(Skin, False, Width - 30)
         Expect(Function() Manager.GetSkinWindow(400) Is Nothing)
     End Sub
