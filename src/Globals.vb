@@ -77,7 +77,7 @@ Public Class Globals
     ''' <summary>
     ''' Position is Left, Center or Right; anything else counts as Left.
     ''' </summary>
-    Public Shared Function GetPostion(ByVal IniFile As IniFile, ByVal Section As String) As Alignment
+    Public Shared Function GetPosition(ByVal IniFile As IniFile, ByVal Section As String) As Alignment
         Select Case IniFile.GetString(Section, "Position", "Left").ToLowerInvariant
             Case "center" : Return Alignment.Center
             Case "right" : Return Alignment.Right

@@ -11,7 +11,7 @@ Public Class SkinItem
         Me.Pos.Y = ThemeFile.GetInteger(Section, "PosY", 0)
         Me.MaxPos.X = ThemeFile.GetInteger(Section, "MaximizedPosX", 0)
         Me.MaxPos.Y = ThemeFile.GetInteger(Section, "MaximizedPosY", 0)
-        Me.Align = GetPostion(ThemeFile, Section)
+        Me.Align = GetPosition(ThemeFile, Section)
     End Sub
     ''' <summary>
     ''' Center ignores the X offset. Right measures the offset from the right edge, so width 300,

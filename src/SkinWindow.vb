@@ -70,7 +70,7 @@ Public Class SkinWindow
     ''' <summary>
     ''' Left, Right and Bottom take no skin of their own; they show whatever Update draws from Skin.
     ''' </summary>
-    WriteOnly Property hWndSkin() As BSSkin
+    WriteOnly Property Theme() As BSSkin
         Set(ByVal Value As BSSkin)
             Top.Skin = Value
             Skin = Value
@@ -170,7 +170,7 @@ Public Class SkinWindow
         ' top 30 high and bottom 8 high gives a frame at (95,96), 810x609. The side and bottom
         ' borders then overlap the parent by 3 px, and the top image ends at 126, which is the
         ' parent's caption plus frame.
-        Move(r.Left - Skin.LeftImg.Width + WinAPI.GetSystemMetrics(WinAPI.SystemMatrix.CXDLGFRAME), r.Top + ((Windows.Forms.SystemInformation.CaptionHeight - Skin.TopImg.Height) + WinAPI.GetSystemMetrics(WinAPI.SystemMatrix.CXDLGFRAME)), r.Width + Skin.LeftImg.Width - WinAPI.GetSystemMetrics(WinAPI.SystemMatrix.CXDLGFRAME) + (Skin.RightImg.Width - WinAPI.GetSystemMetrics(WinAPI.SystemMatrix.CXDLGFRAME)), r.Height - (Windows.Forms.SystemInformation.CaptionHeight - Skin.TopImg.Height + WinAPI.GetSystemMetrics(WinAPI.SystemMatrix.CXDLGFRAME)) + (Skin.BottomImg.Height - WinAPI.GetSystemMetrics(WinAPI.SystemMatrix.CXDLGFRAME)))
+        Move(r.Left - Skin.LeftImg.Width + WinAPI.GetSystemMetrics(WinAPI.SystemMetrics.CXDLGFRAME), r.Top + ((Windows.Forms.SystemInformation.CaptionHeight - Skin.TopImg.Height) + WinAPI.GetSystemMetrics(WinAPI.SystemMetrics.CXDLGFRAME)), r.Width + Skin.LeftImg.Width - WinAPI.GetSystemMetrics(WinAPI.SystemMetrics.CXDLGFRAME) + (Skin.RightImg.Width - WinAPI.GetSystemMetrics(WinAPI.SystemMetrics.CXDLGFRAME)), r.Height - (Windows.Forms.SystemInformation.CaptionHeight - Skin.TopImg.Height + WinAPI.GetSystemMetrics(WinAPI.SystemMetrics.CXDLGFRAME)) + (Skin.BottomImg.Height - WinAPI.GetSystemMetrics(WinAPI.SystemMetrics.CXDLGFRAME)))
     End Sub
 
     Sub Refresh()

@@ -3,23 +3,23 @@
 ''' using Normal as the base.
 ''' </summary>
 Public Class TTSkinConvertor
-    Shared Sub Convert(ByVal SrcPath As String, ByVal DistPath As String)
-        IO.Directory.CreateDirectory(DistPath)
-        My.Computer.FileSystem.CopyDirectory(System.IO.Path.Combine(SrcPath, "Normal"), DistPath, True)
+    Shared Sub Convert(ByVal SrcPath As String, ByVal DestPath As String)
+        IO.Directory.CreateDirectory(DestPath)
+        My.Computer.FileSystem.CopyDirectory(System.IO.Path.Combine(SrcPath, "Normal"), DestPath, True)
         ' The maximized Max-Button becomes the Res-Button. A missing source file throws after the
         ' earlier copies are done, leaving a partial folder.
-        IO.File.Copy(System.IO.Path.Combine(SrcPath, "Maximized\Top.png"), System.IO.Path.Combine(DistPath, "MaximizedTop.png"), True)
-        IO.File.Copy(System.IO.Path.Combine(SrcPath, "Maximized\Max-Button.png"), System.IO.Path.Combine(DistPath, "Res-Button.png"), True)
+        IO.File.Copy(System.IO.Path.Combine(SrcPath, "Maximized\Top.png"), System.IO.Path.Combine(DestPath, "MaximizedTop.png"), True)
+        IO.File.Copy(System.IO.Path.Combine(SrcPath, "Maximized\Max-Button.png"), System.IO.Path.Combine(DestPath, "Res-Button.png"), True)
 
         ' Clears attributes such as read-only on the copies, since the Skin.ini copied from Normal
         ' is rewritten below.
-        For Each Filename As String In IO.Directory.GetFiles(DistPath)
+        For Each Filename As String In IO.Directory.GetFiles(DestPath)
             IO.File.SetAttributes(Filename, IO.FileAttributes.Normal)
         Next
 
         Dim MaximizedIniFile As New IniFile(SrcPath & "/Maximized/Skin.ini")
         Dim NormalIniFile As New IniFile(SrcPath & "/Normal/Skin.ini")
-        Dim IniFile As New IniFile(DistPath & "/Skin.ini")
+        Dim IniFile As New IniFile(DestPath & "/Skin.ini")
 
         Dim MaxPos As Point = Globals.GetPoint(MaximizedIniFile, "MAX-BUTTON")
         Dim MinPos As Point = Globals.GetPoint(MaximizedIniFile, "MIN-BUTTON")

@@ -132,7 +132,7 @@ Public Module WinAPI
         Over = 0
         Alpha = &H1
     End Enum
-    Public Enum SystemMatrix As Integer
+    Public Enum SystemMetrics As Integer
         CYCAPTION = 4
         CXDLGFRAME = 7
     End Enum
@@ -391,7 +391,7 @@ Public Module WinAPI
     Public Declare Auto Function SetWindowRgn Lib "user32.dll" Alias "SetWindowRgn" (ByVal hWnd As IntPtr, ByVal hRgn As IntPtr, ByVal bRedraw As Boolean) As IntPtr
     Public Declare Auto Function GetWindowPlacement Lib "user32.dll" Alias "GetWindowPlacement" (ByVal hWnd As IntPtr, ByRef lpwndpl As WindowPlacement) As Boolean
     Public Declare Auto Function GetWindowRect Lib "user32.dll" Alias "GetWindowRect" (ByVal hWnd As IntPtr, ByRef lpRect As Rect) As Boolean
-    Public Declare Auto Function GetSystemMetrics Lib "user32.dll" Alias "GetSystemMetrics" (ByVal smIndex As SystemMatrix) As Integer
+    Public Declare Auto Function GetSystemMetrics Lib "user32.dll" Alias "GetSystemMetrics" (ByVal smIndex As SystemMetrics) As Integer
     Public Declare Auto Function IsWindowVisible Lib "user32.dll" Alias "IsWindowVisible" (ByVal hwnd As IntPtr) As Boolean
 
 #End Region
@@ -399,13 +399,13 @@ Public Module WinAPI
 #Region "Functions to Handle multiple word types"
 
     ''' <summary>
-    ''' Despite the parameter names, the second argument goes to the high 16 bits and the first to
-    ''' the low 16. Callers pass (X, Y), so X lands low and Y high. For example, MakeDWord(100, 200)
+    ''' The first argument goes to the low 16 bits and the second to the high 16. Callers pass
+    ''' (X, Y), so X lands low and Y high. For example, MakeDWord(100, 200)
     ''' = 200 * 65536 Or 100 = &amp;HC80064. The second argument must lie in -32768..32767 or the
     ''' multiplication overflows Integer.
     ''' </summary>
-    Public Function MakeDWord(ByVal HiWord As Integer, ByVal LoWord As Integer) As IntPtr
-        MakeDWord = (LoWord * CInt(65536)) Or (HiWord And 65535)
+    Public Function MakeDWord(ByVal LoWord As Integer, ByVal HiWord As Integer) As IntPtr
+        MakeDWord = (HiWord * CInt(65536)) Or (LoWord And 65535)
     End Function
     ''' <summary>
     ''' The mask is a Long literal, so the result is always 0..65535 and a negative low word is not

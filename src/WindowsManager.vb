@@ -7,7 +7,7 @@ Public Class WindowsManager
     Public SkinWindowsArray As New ArrayList
     Public Enum BorderSkinMsg
         Activated = &H401
-        TitledChanged = &H402
+        TitleChanged = &H402
         IconChanged = &H403
         Closed = &H404
         MinMax = &H405
@@ -52,7 +52,7 @@ Public Class WindowsManager
     ''' </summary>
     Public Sub RefreshAll()
         For Each skin As SkinWindow In SkinWindowsArray
-            skin.hWndSkin = Settings.GSkin
+            skin.Theme = Settings.GSkin
             skin.Refresh()
             skin.ParentMoved()
         Next
@@ -102,7 +102,7 @@ Public Class WindowsManager
                         ' A non-zero WParam means maximized and zero means restored.
                         If CBool(CInt(m.WParam)) = True Then skin.Maximize()
                         If CBool(CInt(m.WParam)) = False Then skin.Restore()
-                    Case BorderSkinMsg.TitledChanged
+                    Case BorderSkinMsg.TitleChanged
                         skin.TextChanged()
                     Case BorderSkinMsg.VisibleChanged
                         skin.Visible = CBool(CInt(m.WParam))

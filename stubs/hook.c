@@ -14,7 +14,7 @@
 #include "stubs.h"
 
 #define FIFO "desktop.fifo"
-enum { Activated = 0x401, TitledChanged, IconChanged, Closed, MinMax, Sized, Moved, DeActivated, VisibleChanged = 0x40A, EnabledChanged };
+enum { Activated = 0x401, TitleChanged, IconChanged, Closed, MinMax, Sized, Moved, DeActivated, VisibleChanged = 0x40A, EnabledChanged };
 
 static pthread_t reader;
 static volatile int running;
@@ -109,7 +109,7 @@ static void desktop_command(const char *line)
         post_to_program(DeActivated, 0, hwnd);
     } else if (!strcmp(command, "title")) {
         snprintf(w->title, sizeof w->title, "%s", rest);
-        post_to_program(TitledChanged, 0, hwnd);
+        post_to_program(TitleChanged, 0, hwnd);
     } else if (!strcmp(command, "icon")) {
         w->icon = load_icon(rest);
         post_to_program(IconChanged, 0, hwnd);
