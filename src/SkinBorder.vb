@@ -17,13 +17,13 @@ Public Class SkinBorder
             Me.Cursor = CursorsType
         End If
         Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None
-        ' Index -16 sets the style to Popup alone. Index -20 makes the window layered, so its
+        ' The style becomes Popup alone. The extended style makes the window layered, so its
         ' pixels come only from UpdateLayeredWindow, and a tool window, so it stays off the
-        ' taskbar. Index -8 makes the target window the owner, so the border stays above it and is
+        ' taskbar. The target window becomes the owner, so the border stays above it and is
         ' hidden and destroyed together with it.
-        SetWindowLong(Me.Handle, -16, New IntPtr(&H80000000))
-        SetWindowLong(Me.Handle, -20, New IntPtr(WindowExStyles.Layered Or WindowExStyles.ToolWindow Or WindowExStyles.NoParentnotify))
-        SetWindowLong(Me.Handle, -8, hWnd)
+        SetWindowLong(Me.Handle, GetWindowLongFlags.Style, New IntPtr(WindowStyles.Popup))
+        SetWindowLong(Me.Handle, GetWindowLongFlags.ExStyle, New IntPtr(WindowExStyles.Layered Or WindowExStyles.ToolWindow Or WindowExStyles.NoParentnotify))
+        SetWindowLong(Me.Handle, GetWindowLongFlags.hWndParent, hWnd)
     End Sub
 
     Public Sub EnterState(ByVal HitTest As HitTestValues)

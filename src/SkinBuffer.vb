@@ -27,13 +27,13 @@ Public Class SkinBuffer
         Me.DrawPart(Img, Img.GetState(State), New Rectangle(0, 0, Block.Width, Block.Height))
     End Sub
     Public Sub DrawPart(ByRef Img As SkinImg, ByVal State As ImgState, ByRef Rect As Rectangle)
-        Me.DrawPart(Img, Img.GetState(State), New Rectangle(Rect.X, Rect.Y, Rect.Width, Rect.Height))
+        Me.DrawPart(Img, Img.GetState(State), Rect)
     End Sub
     Public Sub DrawButton(ByRef Btn As SkinBtn, ByVal State As ImgState, ByVal BtState As BtnState, ByVal TotalWidth As Int32, Optional ByVal Maximized As Boolean = False)
         Dim BX As Int32 = Btn.X(TotalWidth, Maximized)
         Dim BY As Int32 = Btn.Y(Maximized)
         ' The indexer on Btn gives the source row for both the image state and the button state.
-        Me.DrawPart(Btn, Btn(State, BtState), New Rectangle(Btn.X(TotalWidth, Maximized), Btn.Y(Maximized), Btn.Width, Btn.Height))
+        Me.DrawPart(Btn, Btn(State, BtState), New Rectangle(BX, BY, Btn.Width, Btn.Height))
     End Sub
     Public Sub DrawPart(ByVal Img As SkinImg, ByVal State As Int32, ByRef Rect As Rectangle)
         ' Copies one frame, Img.Width by Img.Height starting at row State, and stretches it to

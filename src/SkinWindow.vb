@@ -213,14 +213,14 @@ Public Class SkinWindow
         If Maximized Then
             ' Maximize lays the frame out at (0,0), so the buffer rectangle doubles as the screen
             ' area to blur.
-            If Settings.BlurEnabled And Maximized Then Skin.DrawBlur(Globals.BorderID.MaximizedTop, New Rectangle(MaximizedTopSrcRect.X, MaximizedTopSrcRect.Y, MaximizedTopSrcRect.Width, MaximizedTopSrcRect.Height), New Point(MaximizedTopSrcRect.X, MaximizedTopSrcRect.Y))
+            If Settings.BlurEnabled Then Skin.DrawBlur(Globals.BorderID.MaximizedTop, MaximizedTopSrcRect, New Point(MaximizedTopSrcRect.X, MaximizedTopSrcRect.Y))
             Skin.DrawBorder(Globals.BorderID.MaximizedTop, State, MaximizedTopSrcRect)
             If Settings.Reflection And State = Globals.ImgState.Activate Then Skin.DrawReflection(X, Y, Width, Skin.MaximizedTopImg.Height, Maximized)
             Skin.DrawTitle(ParentTitle, MaximizedTopSrcRect, ParentIcon, Top.ParentBtns, State, Maximized)
         End If
 
         If Not Maximized Then
-            If Settings.BlurEnabled And Not Maximized Then Skin.DrawBlur(Globals.BorderID.Top, New Rectangle(TopPos.X, TopPos.Y, TopSrcRect.Width, TopSrcRect.Height), New Point(TopSrcRect.X, TopSrcRect.Y))
+            If Settings.BlurEnabled Then Skin.DrawBlur(Globals.BorderID.Top, New Rectangle(TopPos.X, TopPos.Y, TopSrcRect.Width, TopSrcRect.Height), New Point(TopSrcRect.X, TopSrcRect.Y))
             Skin.DrawBorder(Globals.BorderID.Top, State, TopSrcRect)
             If Settings.Reflection And State = Globals.ImgState.Activate Then Skin.DrawReflection(X, Y, Width, Skin.TopImg.Height, Maximized)
             Skin.DrawTitle(ParentTitle, TopSrcRect, ParentIcon, Top.ParentBtns, State, Maximized)
@@ -252,7 +252,7 @@ Public Class SkinWindow
 
         Dim IconHandle As IntPtr = WinAPI.SendMessage(hWndParent, WinAPI.WM_GETICON, IntPtr.Zero, IntPtr.Zero)
         If IconHandle = IntPtr.Zero Then IconHandle = WinAPI.SendMessage(hWndParent, WinAPI.WM_GETICON, New IntPtr(1), IntPtr.Zero)
-        If IconHandle = IntPtr.Zero Then IconHandle = WinAPI.GetClassLong(hWndParent, -34)
+        If IconHandle = IntPtr.Zero Then IconHandle = WinAPI.GetClassLong(hWndParent, WinAPI.GetClassLongFlags.hIconSm)
         If IconHandle = IntPtr.Zero Then IconHandle = WinAPI.SendMessage(hWndParent, WinAPI.WM_QUERYDRAGICON, New IntPtr(1), IntPtr.Zero)
         If IconHandle <> IntPtr.Zero Then Icon = Drawing.Icon.FromHandle(IconHandle)
     End Sub
@@ -282,8 +282,8 @@ Public Class SkinWindow
                 ' Drops any window region, then the frame-changed SetWindowPos makes Windows
                 ' recompute the non-client area without moving, resizing or reordering the window.
                 WinAPI.SetWindowRgn(hWndParent, IntPtr.Zero, True)
-                WinAPI.SendMessage(hWndParent, &H31A, IntPtr.Zero, IntPtr.Zero)
-                WinAPI.SetWindowPos(hWndParent, 0, 0, 0, 0, 0, WinAPI.SWP_FRAMECHANGED Or WinAPI.SWP_NOMOVE Or WinAPI.SWP_NOSIZE Or WinAPI.SWP_NOZORDER)
+                WinAPI.SendMessage(hWndParent, WinAPI.WindowMessages.Themechanged, IntPtr.Zero, IntPtr.Zero)
+                WinAPI.SetWindowPos(hWndParent, WinAPI.hWndInsertAfterFlags.Top, 0, 0, 0, 0, WinAPI.SWP_FRAMECHANGED Or WinAPI.SWP_NOMOVE Or WinAPI.SWP_NOSIZE Or WinAPI.SWP_NOZORDER)
         End Select
     End Sub
     Enum ParentBorderFlags

@@ -20,8 +20,8 @@ Imports System.Runtime.InteropServices
         ParentIcon = Nothing
         ParentTitle = ""
         Skin = Theme
-        ' &H400 is WindowExStyles.ContextHelp. These four flags are read once, at construction.
-        Me.ParentBtns.HelpBox = ((GetWindowLong(hWndParent, GetWindowLongFlags.ExStyle) And &H400) <> 0)
+        ' These four flags are read once, at construction.
+        Me.ParentBtns.HelpBox = ((GetWindowLong(hWndParent, GetWindowLongFlags.ExStyle) And WindowExStyles.ContextHelp) <> 0)
         Me.ParentBtns.MinBox = ((GetWindowLong(hWndParent, GetWindowLongFlags.Style) And WindowStyles.MinimizeBox) <> 0)
         Me.ParentBtns.MaxBox = ((GetWindowLong(hWndParent, GetWindowLongFlags.Style) And WindowStyles.MaximizeBox) <> 0)
         Me.ParentBtns.ResBox = ((GetWindowLong(hWndParent, GetWindowLongFlags.Style) And WindowStyles.Maximize) <> 0)
@@ -62,7 +62,7 @@ Imports System.Runtime.InteropServices
         If e.Button = MouseButtons.Left Then
             ReleaseCapture()
             ' The pressed button acts only when the release point is over that same button.
-            Dim Released As Globals.BtnTest = Skin.HitTest(e.Location, Me.Pos.Size, ParentBtns, (GetWindowLong(hWndParent, GetWindowLongFlags.Style) And WindowStyles.Maximize) <> 0)
+            Dim Released As Globals.BtnTest = Skin.HitTest(e.Location, Me.Pos.Size, ParentBtns, ResBox)
             If Released <> PressedBtn Then Released = Globals.BtnTest.TopBorder
             PressedBtn = Globals.BtnTest.TopBorder
             Select Case Released

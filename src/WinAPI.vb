@@ -76,15 +76,13 @@ Public Module WinAPI
         End Property
         Public ReadOnly Property Size As Drawing.Size
             Get
-                Dim r As Drawing.Size = New Drawing.Size(Width, Height)
-                Return r
+                Return New Drawing.Size(Width, Height)
             End Get
         End Property
 
         Public ReadOnly Property Location As Drawing.Point
             Get
-                Dim r As Drawing.Point = New Drawing.Point(Left, Top)
-                Return r
+                Return New Drawing.Point(Left, Top)
             End Get
         End Property
     End Structure
@@ -405,7 +403,7 @@ Public Module WinAPI
     ''' multiplication overflows Integer.
     ''' </summary>
     Public Function MakeDWord(ByVal LoWord As Integer, ByVal HiWord As Integer) As IntPtr
-        MakeDWord = (HiWord * CInt(65536)) Or (LoWord And 65535)
+        MakeDWord = (HiWord * 65536) Or (LoWord And 65535)
     End Function
     ''' <summary>
     ''' The mask is a Long literal, so the result is always 0..65535 and a negative low word is not

@@ -76,7 +76,7 @@ Public Class WindowsManager
                     ' Only an Activated message adopts an unknown window, and only when its
                     ' process name is not in the exclude list. Any other message for an unknown
                     ' window is dropped.
-                    If m.Msg = &H401 Then
+                    If m.Msg = BorderSkinMsg.Activated Then
                         If Settings.ExcludeList.Contains(GlobalFunc.WinGetProcessName(m.LParam)) = False Then AddNew(m.LParam)
                     End If
                     Exit Sub
@@ -84,9 +84,9 @@ Public Class WindowsManager
                 Select Case m.Msg
                     Case BorderSkinMsg.Activated
                         If Not skin = m.WParam Then skin.Refresh(Globals.ImgState.Activate)
-                        ' Insert-after 0 with no move or size only raises the parent to the top of
+                        ' Insert-after Top with no move or size only raises the parent to the top of
                         ' the z-order, leaving its bounds alone.
-                        WinAPI.SetWindowPos(skin.hWndParent, 0, 0, 0, 0, 0, Globals.SetWindowPosFlags.SWP_NOSIZE Or Globals.SetWindowPosFlags.SWP_NOMOVE)
+                        WinAPI.SetWindowPos(skin.hWndParent, WinAPI.hWndInsertAfterFlags.Top, 0, 0, 0, 0, Globals.SetWindowPosFlags.SWP_NOSIZE Or Globals.SetWindowPosFlags.SWP_NOMOVE)
                     Case BorderSkinMsg.DeActivated
                         If Not skin = m.WParam Then skin.Refresh(Globals.ImgState.DeActivate)
                     Case BorderSkinMsg.Closed
@@ -106,7 +106,7 @@ Public Class WindowsManager
                         skin.TextChanged()
                     Case BorderSkinMsg.VisibleChanged
                         skin.Visible = CBool(CInt(m.WParam))
-                        If CBool(CInt(m.WParam)) = True Then WinAPI.SetWindowPos(skin.hWndParent, 0, 0, 0, 0, 0, Globals.SetWindowPosFlags.SWP_NOSIZE Or Globals.SetWindowPosFlags.SWP_NOMOVE)
+                        If CBool(CInt(m.WParam)) = True Then WinAPI.SetWindowPos(skin.hWndParent, WinAPI.hWndInsertAfterFlags.Top, 0, 0, 0, 0, Globals.SetWindowPosFlags.SWP_NOSIZE Or Globals.SetWindowPosFlags.SWP_NOMOVE)
                     Case BorderSkinMsg.EnabledChanged
                         skin.Enabled = CBool(CInt(m.WParam))
                 End Select
