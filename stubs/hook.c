@@ -63,15 +63,24 @@ static void activate(Win *w)
     post_to_program(Activated, before, w->hwnd);
 }
 
+/* A window's icon is a 32-bit ARGB image whatever file it came from, so the image is drawn into one. */
 static void *load_icon(const char *file)
 {
     uint16_t wide[1024];
     size_t i = 0;
     for (; file[i] && i < 1023; i++) wide[i] = (unsigned char)file[i];
     wide[i] = 0;
-    void *bitmap = NULL;
-    GdipCreateBitmapFromFile(wide, &bitmap);
-    return bitmap;
+    void *image = NULL, *icon = NULL, *graphics;
+    unsigned width, height;
+    if (GdipCreateBitmapFromFile(wide, &image) || !image) return NULL;
+    GdipGetImageWidth(image, &width);
+    GdipGetImageHeight(image, &height);
+    GdipCreateBitmapFromScan0(width, height, 0, PixelFormat32bppARGB, NULL, &icon);
+    GdipGetImageGraphicsContext(icon, &graphics);
+    GdipDrawImageRectRect(graphics, image, 0, 0, width, height, 0, 0, width, height, 2 /* pixels */, NULL, NULL, NULL);
+    GdipDeleteGraphics(graphics);
+    GdipDisposeImage(image);
+    return icon;
 }
 
 /* Runs one line of the pipe; a line it does not know is shown on standard error. */

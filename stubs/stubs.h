@@ -24,6 +24,9 @@ int GdipFillRectangleI(void *graphics, void *brush, int x, int y, int width, int
 int GdipBitmapLockBits(void *bitmap, const GpRect *rect, unsigned flags, int format, BitmapData *data);
 int GdipBitmapUnlockBits(void *bitmap, BitmapData *data);
 int GdipCreateBitmapFromFile(const uint16_t *file, void **bitmap);
+int GdipGetImageWidth(void *image, unsigned *width);
+int GdipGetImageHeight(void *image, unsigned *height);
+int GdipDisposeImage(void *image);
 #define PixelFormat32bppARGB 0x26200A
 
 typedef struct Win {
