@@ -51,8 +51,9 @@ Public Class JobTests
         Send("move 300 150 120 400 300")
         WaitFor(Function() Frame(Skin.Left).Left = 145)
         Assert.Equal(145, Frame(Skin.Left).Left)
-        Dim PaletteIcon As New Bitmap(16, 16)
-        PaletteIcon.Save("Icon.gif", Imaging.ImageFormat.Gif)  ' a palette image, as many icon files are
+        Using PaletteIcon As New Bitmap(16, 16)
+            PaletteIcon.Save("Icon.gif", Imaging.ImageFormat.Gif)  ' a palette image, as many icon files are
+        End Using
         Send("icon 300 Icon.gif")
         Expect(Function() GetType(SkinWindow).GetField("ParentIcon", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).GetValue(Skin) IsNot Nothing)
         Send("deactivate 300")
